@@ -48,4 +48,14 @@ Public Class PerfTestTests
             Assert.Single(Docs("data_user.xml"))
         Next
     End Sub
+
+    <Fact>
+    Public Sub TimingsKeepTheirWholeSeconds()
+        Dim start As New DateTime(2026, 1, 1)
+        Dim out = Capture(Sub() GetType(PerfTest).GetMethod("ShowResults", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).
+            Invoke(Nothing, New Object() {start.AddMilliseconds(3500), start.AddMilliseconds(1200), start, 10}))
+        Assert.Contains("Serializing took about 3500 ms", out)
+        Assert.Contains("Creating the temp Assembly took about 1200 ms", out)
+        Assert.Contains("Average writing took about 230 ms", out)
+    End Sub
 End Class
