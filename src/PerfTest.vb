@@ -98,12 +98,12 @@ Public Class PerfTest
     End Function
 
     Private Shared Sub ShowResults(ByVal endTime As DateTime, ByVal endCtor As DateTime, ByVal start As DateTime, ByVal iterations As Int32)
-        Dim trying As TimeSpan = endTime - start
-        Console.WriteLine("Serializing took about " & trying.TotalMilliseconds & " ms")
-        trying = endCtor - start
-        Console.WriteLine("Creating the temp Assembly took about " & trying.TotalMilliseconds & " ms")
-        trying = endTime - endCtor
+        Dim elapsed As TimeSpan = endTime - start
+        Console.WriteLine("Serializing took about " & elapsed.TotalMilliseconds & " ms")
+        elapsed = endCtor - start
+        Console.WriteLine("Creating the temp Assembly took about " & elapsed.TotalMilliseconds & " ms")
+        elapsed = endTime - endCtor
         ' For example, 50 ms of writing over 100 iterations reports 0.5 ms.
-        Console.WriteLine("Average writing took about " & (CDbl(trying.TotalMilliseconds) / iterations).ToString() & " ms")
+        Console.WriteLine("Average writing took about " & (CDbl(elapsed.TotalMilliseconds) / iterations).ToString() & " ms")
     End Sub
 End Class
