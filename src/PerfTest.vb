@@ -104,6 +104,6 @@ Public Class PerfTest
         Console.WriteLine("Creating the temp Assembly took about " & elapsed.TotalMilliseconds & " ms")
         elapsed = endTime - endCtor
         ' For example, 50 ms of writing over 100 iterations reports 0.5 ms.
-        Console.WriteLine("Average writing took about " & (CDbl(elapsed.TotalMilliseconds) / iterations).ToString() & " ms")
+        Console.WriteLine("Average writing took about " & (elapsed.TotalMilliseconds / iterations).ToString() & " ms")
     End Sub
 End Class
